@@ -31,11 +31,12 @@ Module modInstaller
             End If
 
             If Not (IsNothing(g_bilicData)) Then
-                Dim ofile As New System.IO.FileStream(strFileName, IO.FileMode.Create)
-                ofile.Write(g_bilicData, 0, g_bilicData.Length)
-                ofile.Flush()
-                ofile.Close()
-                ofile.Dispose()
+                Using ofile As New System.IO.FileStream(strFileName, IO.FileMode.Create)
+                    ofile.Write(g_bilicData, 0, g_bilicData.Length)
+                    ofile.Flush()
+                    ofile.Close()
+                    ofile.Dispose()
+                End Using
                 g_bilicData = Nothing
             End If
             FileClose()
