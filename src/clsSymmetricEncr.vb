@@ -28,7 +28,7 @@ Friend Class clsSymmetricEncr
         End Using
     End Function
 
-    Friend Shared Function DecyrptString2(ByVal bCipher As Byte(), ByVal bKey As Byte(), ByVal ssPassword As SecureString, ByVal bIV As Byte(), ByVal iKeySize As Integer) As MemoryStream
+    Friend Shared Function DecryptString2(ByVal bCipher As Byte(), ByVal bKey As Byte(), ByVal ssPassword As SecureString, ByVal bIV As Byte(), ByVal iKeySize As Integer) As MemoryStream
         Using alg As SymmetricAlgorithm = createAlgorithm(bKey, ssPassword, bIV, iKeySize)
             Dim bClear As Byte() = alg.CreateDecryptor().TransformFinalBlock(bCipher, 0, bCipher.Length)
             Return New MemoryStream(bClear, 0, bClear.Length, True, True)

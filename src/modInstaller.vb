@@ -21,23 +21,23 @@ Module modInstaller
     Private Sub unPackResource(ByVal strItemName As String, ByVal strFileName As String, ByVal bString As Boolean)
         'strItemName is name of resource item that is being unpacked.
         'strFileName is name of file that the resource item will be unpacked to.
-        Dim g_bilicData As Byte() = Nothing
+        Dim bItemData As Byte() = Nothing
 
         Try
             If bString Then
-                g_bilicData = System.Text.Encoding.UTF8.GetBytes(My.Resources.GetItemString(strItemName))
+                bItemData = System.Text.Encoding.UTF8.GetBytes(My.Resources.GetItemString(strItemName))
             Else
-                g_bilicData = My.Resources.GetItem(strItemName)
+                bItemData = My.Resources.GetItem(strItemName)
             End If
 
-            If Not (IsNothing(g_bilicData)) Then
+            If Not (IsNothing(bItemData)) Then
                 Using ofile As New System.IO.FileStream(strFileName, IO.FileMode.Create)
-                    ofile.Write(g_bilicData, 0, g_bilicData.Length)
+                    ofile.Write(bItemData, 0, bItemData.Length)
                     ofile.Flush()
                     ofile.Close()
                     ofile.Dispose()
                 End Using
-                g_bilicData = Nothing
+                bItemData = Nothing
             End If
             FileClose()
         Catch ex As Exception
@@ -51,7 +51,7 @@ Module modInstaller
     ''' </summary>
     Friend Sub installApp(ByVal g_AppFold As String, ByVal g_SetFold As String)
         Dim LKey As Microsoft.Win32.RegistryKey
-        Dim g_setFile As String
+        Dim sTempLicFile As String
 
         Try
             'application files
@@ -183,12 +183,12 @@ Module modInstaller
             End Try
 
             'move temp file to sett loc if found
-            g_setFile = Environment.GetEnvironmentVariable("temp") & "\xCELLhash.xml"
-            If File.Exists(g_setFile) Then
+            sTempLicFile = Environment.GetEnvironmentVariable("temp") & "\xCELLhash.xml"
+            If File.Exists(sTempLicFile) Then
                 Try
-                    File.Copy(g_setFile, g_SetFold & "\license.xml", True)
+                    File.Copy(sTempLicFile, g_SetFold & "\license.xml", True)
                     File.SetAttributes(g_SetFold & "\license.xml", FileAttributes.ReadOnly)
-                    File.Delete(g_setFile)
+                    File.Delete(sTempLicFile)
                     If g_Settings("TransID").Length > 0 Then
                         File.WriteAllText(g_SetFold & "\TID.txt", g_Settings("TransID"))
                     End If
@@ -286,7 +286,7 @@ Module modInstaller
     ''' </summary>
     Friend Function isExcelRunning() As Boolean
         On Error Resume Next
-        Dim bIsRuning As Boolean = False
+        Dim bIsRunning As Boolean = False
         Dim pCol As Process()
         Dim pMod As ProcessModule
 
@@ -295,13 +295,13 @@ Module modInstaller
             For Each pMod In p.Modules
                 If Not pMod Is Nothing Then 'if we're handling the main module
                     If pMod.ModuleName.ToString.ToLower.Contains("excel") And pMod.ModuleName.ToString.ToLower.Contains(".exe") Then
-                        bIsRuning = True
+                        bIsRunning = True
                         Exit For
                     End If
                 End If
             Next
         Next
-        Return bIsRuning
+        Return bIsRunning
     End Function
     ''' <summary>
     ''' This returns True if license.xml exists or user.dat exists. The 2 and 3 only matter as being
@@ -342,7 +342,7 @@ Module modInstaller
     ''' </summary>
     Friend Function ReadSettingsFromFile(ByVal sSetFile As String) As Dictionary(Of String, String)
         Dim g_msDecr As MemoryStream
-        Dim tempKey As New Dictionary(Of String, String)
+        Dim dicSettings As New Dictionary(Of String, String)
 
         Try
             If File.Exists(sSetFile) Then
@@ -356,7 +356,7 @@ Module modInstaller
                 'decrypt settings
                 clsSymmetricEncr.AlgorithmName = "RIJNDAEL"
                 clsSymmetricEncr.gSalt = "REPLACE_WITH_SALT"
-                g_msDecr = clsSymmetricEncr.DecyrptString2(ProtectedData.Unprotect(File.ReadAllBytes(sSetFile), Nothing, DataProtectionScope.LocalMachine), Nothing, ss, Nothing, 0)
+                g_msDecr = clsSymmetricEncr.DecryptString2(ProtectedData.Unprotect(File.ReadAllBytes(sSetFile), Nothing, DataProtectionScope.LocalMachine), Nothing, ss, Nothing, 0)
 
                 'unprotect by same user process
                 ProtectedMemory.Unprotect(g_msDecr.GetBuffer, MemoryProtectionScope.SameLogon)
@@ -376,7 +376,7 @@ Module modInstaller
                     ' "<TryCnt>00</TryCnt>" gives key Substring(1, 7 - 1) = "TryCnt" and value
                     ' Substring(8, 10 - 7 - 1) = "00". A malformed line or a repeated element name
                     ' throws, and the caller only sees the [101] message.
-                    tempKey.Add(sEntry.Trim.Substring(sEntry.Trim.IndexOf("<") + 1, sEntry.Trim.IndexOf(">") - 1), sEntry.Trim.Substring(sEntry.Trim.IndexOf(">") + 1, sEntry.Trim.IndexOf("</") - sEntry.Trim.IndexOf(">") - 1))
+                    dicSettings.Add(sEntry.Trim.Substring(sEntry.Trim.IndexOf("<") + 1, sEntry.Trim.IndexOf(">") - 1), sEntry.Trim.Substring(sEntry.Trim.IndexOf(">") + 1, sEntry.Trim.IndexOf("</") - sEntry.Trim.IndexOf(">") - 1))
                 Next
 
                 g_msDecr.Flush()
@@ -384,7 +384,7 @@ Module modInstaller
             Else
                 Throw New ApplicationException("Unable to read your xCELLhash settings file. [101]")
             End If
-            Return tempKey
+            Return dicSettings
         Catch ex As Exception
             Throw New ApplicationException("Unable to read your xCELLhash settings file. [101]")
         End Try
@@ -402,8 +402,8 @@ Module modInstaller
             clsSymmetricEncr.AlgorithmName = "RIJNDAEL"
             clsSymmetricEncr.gSalt = "REPLACE_WITH_SALT"
             Dim msWriteXmlTo As New MemoryStream
-            Dim utf16WriteBuffer As New XmlWriterSettings With {.Indent = True}
-            Using writer As XmlWriter = XmlWriter.Create(msWriteXmlTo, utf16WriteBuffer)
+            Dim writerSettings As New XmlWriterSettings With {.Indent = True}
+            Using writer As XmlWriter = XmlWriter.Create(msWriteXmlTo, writerSettings)
                 'write my settings
                 writer.WriteStartDocument(True)
                 writer.WriteStartElement("root")
@@ -490,8 +490,8 @@ Module modInstaller
             ' Get a DirectorySecurity object that represents the 
             ' current security settings.
             Dim dSecurity As DirectorySecurity = Directory.GetAccessControl(strFolder, AccessControlSections.Access)
-            Dim sidEveryone As New SecurityIdentifier("S-1-0-0")
-            Dim sidUsers As New SecurityIdentifier(WellKnownSidType.BuiltinUsersSid, sidEveryone)
+            Dim sidNull As New SecurityIdentifier("S-1-0-0")
+            Dim sidUsers As New SecurityIdentifier(WellKnownSidType.BuiltinUsersSid, sidNull)
             Dim accRule As New FileSystemAccessRule(sidUsers, FileSystemRights.Modify, InheritanceFlags.ObjectInherit, PropagationFlags.None, AccessControlType.Allow)
             dSecurity.AddAccessRule(accRule)
             Directory.SetAccessControl(strFolder, dSecurity)
