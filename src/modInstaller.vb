@@ -97,7 +97,7 @@ Module modInstaller
 
             Try
                 'register application
-                Dim g_sSysVer As String = RuntimeEnvironment.GetSystemVersion().ToString()
+                Dim g_sSysVer As String = RuntimeEnvironment.GetSystemVersion()
                 Dim g_sRegFile As String = "\Microsoft.NET\Framework\" & g_sSysVer & "\Regasm.exe"
                 ' A 64-bit Excel needs the Framework64 Regasm so the COM registration lands in the
                 ' 64-bit registry view.
@@ -123,7 +123,7 @@ Module modInstaller
                 OurProcess.WaitForExit()
                 g_dicInstallChecks.Add("RGA", sErrStatus.ToString())
             Catch ex As Exception
-                g_dicInstallChecks.Add("RGA", ex.Message.ToString)
+                g_dicInstallChecks.Add("RGA", ex.Message)
                 Throw New Exception("ERROR (200)")
             End Try
 
@@ -162,14 +162,13 @@ Module modInstaller
             LKey.SetValue("DisplayVersion", System.Diagnostics.FileVersionInfo.GetVersionInfo(g_AppFold + "\xCELLhash.dll").FileVersion.ToString(), Microsoft.Win32.RegistryValueKind.String)
             ' This points at a copy of this executable under CommonApplicationData\PRIBEVIO, which
             ' must already be there.
-            LKey.SetValue("UninstallString", g_sCommonAppFldr & "\PRIBEVIO\" & Assembly.GetExecutingAssembly.GetName().Name.ToString & ".exe", Microsoft.Win32.RegistryValueKind.String)
+            LKey.SetValue("UninstallString", g_sCommonAppFldr & "\PRIBEVIO\" & Assembly.GetExecutingAssembly.GetName().Name & ".exe", Microsoft.Win32.RegistryValueKind.String)
             LKey.SetValue("Publisher", "QuadeDor Solutions, LLC", Microsoft.Win32.RegistryValueKind.String)
             LKey.SetValue("URLInfoAbout", "http://www.QuadeDorSolutions.example", Microsoft.Win32.RegistryValueKind.String)
             LKey.SetValue("DisplayIcon", g_sCommonAppFldr & "\PRIBEVIO\" & System.IO.Path.GetFileName(Assembly.GetExecutingAssembly().Location), Microsoft.Win32.RegistryValueKind.String)
-            Dim dllFile As FileInfo = New FileInfo(g_AppFold & "\xCELLhash.dll")
             ' EstimatedSize is in KB, and the factor is about 1/1024. For example, 204,800 bytes
             ' gives about 199.99996, which is stored as a DWORD of 200.
-            LKey.SetValue("EstimatedSize", dllFile.Length * 0.000976562, Microsoft.Win32.RegistryValueKind.DWord)
+            LKey.SetValue("EstimatedSize", New FileInfo(g_AppFold & "\xCELLhash.dll").Length * 0.000976562, Microsoft.Win32.RegistryValueKind.DWord)
 
             'create settings file
             Try
@@ -178,7 +177,7 @@ Module modInstaller
                 'set settings folder permissions
                 Set_Folder_Permissions(g_SetFold)
             Catch ex As Exception
-                g_dicInstallChecks.Add("SET", ex.Message.ToString)
+                g_dicInstallChecks.Add("SET", ex.Message)
                 Throw New Exception("ERROR (400)")
             End Try
 
@@ -205,7 +204,7 @@ Module modInstaller
             File.WriteAllText(g_AppFold & "\INSTALL_LOG.TXT", Convert.ToBase64String(Encoding.Unicode.GetBytes(sTemp.ToString)))
             ' Only the message is passed on, so callers see the stage codes 200, 300 and 400, or
             ' the inner message.
-            Throw New Exception(ex.Message.ToString)
+            Throw New Exception(ex.Message)
         End Try
     End Sub
     ''' <summary>
@@ -221,7 +220,7 @@ Module modInstaller
                 ' DLL.
                 If File.Exists(g_appFold & "\xCELLhash.dll") Then
                     'unregister dll
-                    Dim g_sSysVer As String = RuntimeEnvironment.GetSystemVersion().ToString()
+                    Dim g_sSysVer As String = RuntimeEnvironment.GetSystemVersion()
                     Dim g_sRegFile As String = "\Microsoft.NET\Framework\" & g_sSysVer & "\Regasm.exe"
                     If g_dicInstallChecks("ExcelArch") = 64 Then
                         'if x64 then open x64 subfol regasm
@@ -287,14 +286,12 @@ Module modInstaller
     Friend Function isExcelRunning() As Boolean
         On Error Resume Next
         Dim bIsRunning As Boolean = False
-        Dim pCol As Process()
         Dim pMod As ProcessModule
 
-        pCol = Process.GetProcesses(".")
-        For Each p As Process In pCol
+        For Each p As Process In Process.GetProcesses(".")
             For Each pMod In p.Modules
                 If Not pMod Is Nothing Then 'if we're handling the main module
-                    If pMod.ModuleName.ToString.ToLower.Contains("excel") And pMod.ModuleName.ToString.ToLower.Contains(".exe") Then
+                    If pMod.ModuleName.ToLower.Contains("excel") And pMod.ModuleName.ToLower.Contains(".exe") Then
                         bIsRunning = True
                         Exit For
                     End If
@@ -348,8 +345,7 @@ Module modInstaller
             If File.Exists(sSetFile) Then
                 'generate hash key
                 Dim ss As New SecureString
-                Dim str As String = generateMachineID()
-                For Each c As Char In str
+                For Each c As Char In generateMachineID()
                     ss.AppendChar(c)
                 Next
 
@@ -430,8 +426,7 @@ Module modInstaller
 
             'generate hash key for machine specific encryption
             ss = New SecureString
-            Dim str As String = generateMachineID()
-            For Each c As Char In str
+            For Each c As Char In generateMachineID()
                 ss.AppendChar(c)
             Next
             ' GetBuffer exposes the whole backing array, and ProtectedMemory needs a length that
@@ -523,8 +518,8 @@ Module modInstaller
                     If g_sCred(0).Equals("CANCEL") Then
                         Throw New System.Exception("Proxy Credentials Cancelled.")
                     Else
-                        sProxyUser = g_sCred(0).ToString
-                        sProxyPass = g_sCred(1).ToString
+                        sProxyUser = g_sCred(0)
+                        sProxyPass = g_sCred(1)
                     End If
                 End If
             End If
